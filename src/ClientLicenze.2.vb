@@ -47,7 +47,7 @@ Public NotInheritable Class ClientLicenze
                             url = TryCast(k?.GetValue("Url"), String)
                         End Using
                     End Using
-                Catch ex As Exception When TypeOf ex Is Security.SecurityException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is IOException
+                Catch ex As Exception When TypeOf ex Is System.Security.SecurityException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is IOException
                 End Try
             End If
             If String.IsNullOrWhiteSpace(url) Then url = URL_PREDEFINITO
@@ -67,7 +67,7 @@ Public NotInheritable Class ClientLicenze
                         id = TryCast(k?.GetValue("MachineGuid"), String)
                     End Using
                 End Using
-            Catch ex As Exception When TypeOf ex Is Security.SecurityException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is IOException
+            Catch ex As Exception When TypeOf ex Is System.Security.SecurityException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is IOException
             End Try
             ' With the machine-name fallback, the id changes if the computer is renamed.
             If String.IsNullOrWhiteSpace(id) Then id = Environment.MachineName

@@ -129,7 +129,7 @@ Public Class FormRegistrazione
             ' Opens the page in the default browser. If no handler is available, the address is
             ' shown so it can be opened by hand.
             Process.Start(ClientLicenze.UrlServizio & "/privacy.html")
-        Catch ex As ComponentModel.Win32Exception
+        Catch ex As System.ComponentModel.Win32Exception
             MessageBox.Show(Me, ClientLicenze.UrlServizio & "/privacy.html",
                             "Informativa sulla privacy", MessageBoxButtons.OK,
                             MessageBoxIcon.Information)

@@ -87,7 +87,7 @@ Public Module GestioneLicenza
             Return New SituazioneLicenza With {.Stato = StatoLicenza.Prova, .GiorniRimasti = GIORNI_PROVA}
         End If
         Return New SituazioneLicenza With {
-            .Stato = If(stato.ProvaInCorso(adesso), StatoLicenza.Prova, StatoLicenza.ProvaTrascorsa),
+            .Stato = If(stato.ProvaInCorso(adesso), StatoLicenza.Prova, StatoLicenza.ProvaScaduta),
             .GiorniRimasti = Math.Max(0, Math.Min(GIORNI_PROVA, stato.GiorniRimastiA(adesso))),
             .Avviso = stato.Avviso}
     End Function

@@ -90,7 +90,7 @@ Public NotInheritable Class MonitorTraffico
 
             Dim rx As Long, tx As Long, proprieta As IPInterfaceProperties
             Try
-                Dim statistiche = scheda.GetIPStatistics()
+                Dim statistiche = scheda.GetIPv4Statistics()
                 rx = statistiche.BytesReceived
                 tx = statistiche.BytesSent
                 proprieta = scheda.GetIPProperties()
