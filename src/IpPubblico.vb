@@ -105,7 +105,7 @@ Public NotInheritable Class IpPubblico
     Private Shared Async Function PrimoValidoAsync(servizi As String(), famiglia As AddressFamily) As Task(Of String)
         For Each servizio In servizi
             Try
-                Dim risposta As String = Await Http.GetStringAsync(servizio).ConfigureAwait(False)
+                Dim risposta As String = Await Http.GetStringAsync(ServiziPubblici.Indirizzo(servizio)).ConfigureAwait(False)
                 Dim ip As IPAddress = Nothing
                 ' Trim removes the trailing newline that some services send. The family check
                 ' rejects an IPv4 answer given to an IPv6 request, and ToString normalises the
@@ -134,7 +134,7 @@ Public NotInheritable Class IpPubblico
         Try
             ' If this fails, Organizzazione and Localita stay "", so the next LeggiAsync call
             ' retries the lookup.
-            Dim json As String = Await Http.GetStringAsync("https://ipinfo.io/" & info.Principale & "/json").ConfigureAwait(False)
+            Dim json As String = Await Http.GetStringAsync(ServiziPubblici.Indirizzo("https://ipinfo.io/" & info.Principale & "/json")).ConfigureAwait(False)
             info.Organizzazione = CampoJson(json, "org")
             Dim parti() As String = {CampoJson(json, "city"), CampoJson(json, "region"), CampoJson(json, "country")}
             ' Empty parts are dropped and repeated ones merged. For example, city "Singapore",

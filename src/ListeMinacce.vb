@@ -155,7 +155,7 @@ Public NotInheritable Class ListeMinacce
         ' list on disk.
         Dim temp = percorso & ".tmp"
         Try
-            Using risposta = Await Http.GetAsync(fonte.Url, HttpCompletionOption.ResponseHeadersRead).ConfigureAwait(False)
+            Using risposta = Await Http.GetAsync(ServiziPubblici.Indirizzo(fonte.Url), HttpCompletionOption.ResponseHeadersRead).ConfigureAwait(False)
                 risposta.EnsureSuccessStatusCode()
                 Using flusso = Await risposta.Content.ReadAsStreamAsync().ConfigureAwait(False)
                     Using uscita = New FileStream(temp, FileMode.Create, FileAccess.Write)
