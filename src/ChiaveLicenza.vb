@@ -130,7 +130,7 @@ Public NotInheritable Class ChiaveLicenza
     Public Shared Function CaricaChiavePubblica(base64 As String) As ECDsa
 
         Dim punto() As Byte = Convert.FromBase64String(base64)
-        Return ECDsa.Create(New ECParameters With {
+        Return EcdsaPortabile.Crea(New ECParameters With {
             .Curve = ECCurve.NamedCurves.nistP256,
             .Q = New ECPoint With {
                 .X = punto.Take(32).ToArray(),

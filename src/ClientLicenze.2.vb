@@ -215,10 +215,7 @@ Public NotInheritable Class ClientLicenze
             Dim firma As String = TryCast(avvolucro?("firma"), String)
             If dati Is Nothing OrElse firma Is Nothing Then Return Nothing
 
-            Dim raw As Byte() = Convert.FromBase64String(CHIAVE_PUBBLICA)
-            Using verificatore As ECDsa = ECDsa.Create(New ECParameters() With {
-                .Curve = ECCurve.NamedCurves.nistP256, .Q = New ECPoint() With {
-                .X = raw.Take(32).ToArray(), .Y = raw.Skip(32).Take(32).ToArray()}})
+            Using verificatore As ECDsa = ChiaveLicenza.CaricaChiavePubblica(CHIAVE_PUBBLICA)
                 ' The signature covers the exact UTF-8 bytes of the "dati" string as received.
                 ' For this reason the whole reply text is saved, and it is verified again
                 ' every time it is read.

@@ -31,10 +31,15 @@ Public Module TestiLegali
     Public Sub Apri(nome As String)
         Try
             ' The text is copied to a temporary file because the external viewer needs a path;
-            ' Process.Start opens it with the program registered for the extension.
+            ' Process.Start opens it with the program registered for the extension. Mono refuses a
+            ' file that is not executable instead of handing it on, so there xdg-open gets it.
             Dim percorso = Path.Combine(Path.GetTempPath(), "MonitorPC-" & nome)
             File.WriteAllText(percorso, Testo(nome), Encoding.UTF8)
-            Process.Start(percorso)
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                Process.Start("xdg-open", """" & percorso & """")
+            Else
+                Process.Start(percorso)
+            End If
         Catch ex As Exception
             ' Any failure in writing or opening only shows a warning and is never rethrown.
             MessageBox.Show("Impossibile aprire " & nome & ": " & ex.Message,

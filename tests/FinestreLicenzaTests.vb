@@ -1,0 +1,130 @@
+Imports System.Reflection
+Imports System.Threading
+Imports System.Windows.Forms
+
+''' <summary>
+''' Registrazione, attivazione e controllo della prova contro il server sostitutivo, che rifiuta
+''' ogni richiesta. Le finestre girano sotto Xvfb, con la coda dei messaggi smaltita dal test.
+''' </summary>
+Public Class FinestreLicenzaTests
+    Implements IClassFixture(Of ServerDiProva)
+
+    Private Shared Function Campo(Of T)(oggetto As Object, nome As String) As T
+        Return CType(oggetto.GetType().GetField(nome, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oggetto), T)
+    End Function
+
+    Private Shared Sub Chiama(oggetto As Object, metodo As String)
+        oggetto.GetType().GetMethod(metodo, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oggetto, {Nothing, EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Runs the test with the program's UI synchronization context, pumping messages while waiting.</summary>
+    Private Shared Sub ConInterfaccia(prova As Action(Of Func(Of Func(Of Boolean), Boolean)))
+        Dim precedente = SynchronizationContext.Current
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Try
+            prova(Function(condizione)
+                      Dim limite = Date.Now.AddSeconds(20)
+                      While Not condizione() AndAlso Date.Now < limite
+                          Application.DoEvents()
+                          Thread.Sleep(10)
+                      End While
+                      Return condizione()
+                  End Function)
+        Finally
+            SynchronizationContext.SetSynchronizationContext(precedente)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Registrazione_ControlliInOrdinePoiRifiutoDelServizio()
+        ConInterfaccia(
+            Sub(attendi)
+                Using finestra As New FormRegistrazione(GestioneLicenza.Client, "MonitorPC")
+                    finestra.Show()
+                    Dim esito = Campo(Of Label)(finestra, "lblEsito")
+                    Dim passi = {
+                        Tuple.Create("txtNome", "Inserisci il cognome."),
+                        Tuple.Create("txtCognome", "Inserisci un indirizzo email valido."),
+                        Tuple.Create("txtEmail", "Inserisci il nome dell'azienda."),
+                        Tuple.Create("txtAzienda", "Per registrarti devi accettare l'informativa sulla privacy e il trattamento dei dati.")}
+                    Campo(Of TextBox)(finestra, "txtNome").Text = "   "
+                    Chiama(finestra, "Registra")
+                    Assert.Equal("Inserisci il nome.", esito.Text)
+                    Campo(Of TextBox)(finestra, "txtEmail").Text = "mario.rossi"
+                    For Each passo In passi
+                        Campo(Of TextBox)(finestra, passo.Item1).Text = If(passo.Item1 = "txtEmail", "mario@rossi.example", "Rossi")
+                        Chiama(finestra, "Registra")
+                        Assert.Equal(passo.Item2, esito.Text)
+                    Next
+                    Campo(Of CheckBox)(finestra, "chkPrivacy").Checked = True
+                    Chiama(finestra, "Registra")
+                    Assert.Equal(passi.Last().Item2, esito.Text)
+
+                    Campo(Of CheckBox)(finestra, "chkGdpr").Checked = True
+                    Chiama(finestra, "Registra")
+                    Assert.True(attendi(Function() esito.Text = ServerServizi.ServerServizi.RIFIUTO), esito.Text)
+                    Assert.True(Campo(Of Button)(finestra, "btnRegistra").Enabled)
+                    Assert.Equal(DialogResult.None, finestra.DialogResult)
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Attivazione_CodiceVuotoNonChiamaPoiRifiuto()
+        ConInterfaccia(
+            Sub(attendi)
+                Dim chiamate = 0
+                Dim attiva = Function(codice As String)
+                                 Interlocked.Increment(chiamate)
+                                 Return GestioneLicenza.Attiva(codice)
+                             End Function
+                Using finestra As New FormAttivazione(GestioneLicenza.Client, "MonitorPC", "Prova terminata.", attiva, "Esci")
+                    finestra.Show()
+                    Dim codice = Campo(Of TextBox)(finestra, "txtCodice")
+                    Dim errore = Campo(Of Label)(finestra, "lblErrore")
+                    codice.Text = "   "
+                    Chiama(finestra, "AttivaClic")
+                    Assert.Equal(0, chiamate)
+                    Assert.Equal("", errore.Text)
+
+                    codice.Text = "abcd-1234"
+                    Chiama(finestra, "AttivaClic")
+                    Assert.True(attendi(Function() errore.Text <> ""))
+                    Assert.Equal(ServerServizi.ServerServizi.RIFIUTO, errore.Text)
+                    Assert.Equal(1, chiamate)
+                    Assert.True(Campo(Of Button)(finestra, "btnAttiva").Enabled)
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FormLicenza_ChiusuraAnnullataSeLaSituazioneNonEUtilizzabile()
+        For Each caso In {Tuple.Create(StatoLicenza.ProvaScaduta, DialogResult.Cancel), Tuple.Create(StatoLicenza.Prova, DialogResult.OK)}
+            Using finestra As New FormLicenza(New SituazioneLicenza With {.Stato = caso.Item1, .GiorniRimasti = 3}, True)
+                finestra.Show()
+                finestra.Close()
+                Assert.Equal(caso.Item2, finestra.DialogResult)
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ControlloProva_ServizioRaggiunto_FermaEPassaLEsito()
+        ConInterfaccia(
+            Sub(attendi)
+                Dim ricevuto As EsitoServizio = Nothing
+                Dim chiuso = False
+                Using controllo As New ControlloProva("MonitorPC", AddressOf GestioneLicenza.ContattaServizio,
+                                                      Sub(e) ricevuto = e, Sub() chiuso = True)
+                    controllo.Avvia()
+                    Assert.True(controllo.InCorso)
+                    Chiama(controllo, "Controlla")
+                    Assert.True(attendi(Function() ricevuto IsNot Nothing))
+                    Assert.True(ricevuto.Raggiunto)
+                    Assert.False(controllo.InCorso)
+                    Assert.False(chiuso)
+                End Using
+            End Sub)
+    End Sub
+
+End Class
