@@ -6,6 +6,9 @@ Imports System.Net
 ''' </summary>
 Public Class SorveglianzaTests
 
+    Private ReadOnly pericolosa As New FonteMinacce With {.Nome = "A", .Livello = LivelloRischio.Pericoloso}
+    Private ReadOnly sospetta As New FonteMinacce With {.Nome = "B", .Livello = LivelloRischio.Sospetto}
+
     Private Shared Function CartellaElenchi(phishing As String) As String
         Dim cartella = Path.Combine(Path.GetTempPath(), "MonitorPC.Tests", Guid.NewGuid().ToString("N"), "elenchi")
         Directory.CreateDirectory(cartella)
@@ -92,8 +95,6 @@ Public Class SorveglianzaTests
 
     <Fact>
     Public Sub IndiceMinacce_PuntiRetiFusePrefissiEMappati()
-        Dim pericolosa As New FonteMinacce With {.Nome = "A", .Livello = LivelloRischio.Pericoloso}
-        Dim sospetta As New FonteMinacce With {.Nome = "B", .Livello = LivelloRischio.Sospetto}
         Dim indice As New IndiceMinacce()
         Assert.True(indice.AggiungiIndirizzo("192.0.2.1", sospetta))
         Assert.True(indice.AggiungiIndirizzo("192.0.2.1", pericolosa))
@@ -122,8 +123,6 @@ Public Class SorveglianzaTests
 
     <Fact>
     Public Sub IndiceMinacce_DominiSottodominiEAffidabili()
-        Dim pericolosa As New FonteMinacce With {.Nome = "A", .Livello = LivelloRischio.Pericoloso}
-        Dim sospetta As New FonteMinacce With {.Nome = "B", .Livello = LivelloRischio.Sospetto}
         Dim indice As New IndiceMinacce()
         Assert.True(indice.AggiungiDominio("Tracker.IO.", sospetta))
         Assert.True(indice.AggiungiDominio("dev.tracker.io", pericolosa))

@@ -18,29 +18,17 @@ Namespace System.Windows.Forms.DataVisualization.Charting
 
     Public Enum ChartValueType
         Auto = 0
-        [Double] = 1
         DateTime = 8
     End Enum
 
     Public Enum DateTimeIntervalType
         Auto = 0
-        Number = 1
-        Years = 2
-        Months = 3
-        Weeks = 4
-        Days = 5
-        Hours = 6
-        Minutes = 7
         Seconds = 8
-        Milliseconds = 9
-        NotSet = 10
     End Enum
 
     Public Enum Docking
         Top = 0
         Right = 1
-        Bottom = 2
-        Left = 3
     End Enum
 
     ''' <summary>Collection whose elements can also be found by name.</summary>
