@@ -5,9 +5,7 @@
 ' legend at the top, the Y title and the X labels.
 Imports System.Collections.ObjectModel
 Imports System.ComponentModel
-Imports System.Drawing
 Imports System.Drawing.Drawing2D
-Imports System.Windows.Forms
 
 Namespace System.Windows.Forms.DataVisualization.Charting
 

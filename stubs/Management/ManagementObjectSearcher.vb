@@ -6,9 +6,7 @@
 ' cache, so the rows come from a hosts-format file, /etc/hosts or the file named by the
 ' MONITORPC_HOSTS environment variable. Any other namespace or class raises ManagementException.
 Imports System.Collections
-Imports System.Collections.Generic
 Imports System.IO
-Imports System.Linq
 Imports System.Net
 Imports System.Text.RegularExpressions
 
