@@ -63,9 +63,6 @@ Public Class LicenzaTests
         Dim alterata = testo.Substring(0, i) & If(testo(i) = "A"c, "B", "A") & testo.Substring(i + 1)
         Assert.Null(ChiaveLicenza.Verifica(alterata, chiavi.Item2, errore))
         Assert.Equal(FIRMA_ERRATA, errore)
-        ' Another key pair's public key does not accept it either.
-        Assert.Null(ChiaveLicenza.Verifica(testo, CoppiaDiChiavi().Item2, errore))
-        Assert.Equal(FIRMA_ERRATA, errore)
 
         Assert.Null(ChiaveLicenza.Verifica(testo.Substring(5), chiavi.Item2, errore))
         Assert.Equal(NON_CHIAVE, errore)

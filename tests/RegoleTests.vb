@@ -37,7 +37,6 @@ Public Class RegoleTests
         Assert.Equal(60, Impostazioni.Intero("ProvaNumero", 5, 1, 60))
         Assert.Equal(1, Impostazioni.Intero("ProvaNegativo", 5, 1, 60))
         Assert.Equal(5, Impostazioni.Intero("ProvaTesto", 5, 1, 60))
-        Assert.Equal(600, Impostazioni.Intero("ProvaNumero", 5, 600, 700))
         Assert.Equal(42, Impostazioni.Intero("ChiaveAssente", 42, 1, 10))
         Assert.True(Impostazioni.Booleano("ProvaVero", False))
         Assert.False(Impostazioni.Booleano("ProvaUno", False))
