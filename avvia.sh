@@ -13,6 +13,8 @@ mono stubs/ServerServizi/bin/Debug/net48/ServerServizi.exe "http://127.0.0.1:$po
 server=$!
 trap 'kill $server 2>/dev/null' EXIT
 export SOLLAZO_LICENZE_URL="http://127.0.0.1:$porta" MONITORPC_SERVIZI_URL="http://127.0.0.1:$porta"
+# stubs/explorer stands in for Windows Explorer, which "Apri la cartella del programma" starts.
+export PATH="$PWD/stubs/explorer:$PATH"
 if [ -n "${DISPLAY:-}" ]; then
   mono src/bin/Debug/net48/MonitorPC.exe "$@"
 else

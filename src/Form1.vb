@@ -837,9 +837,9 @@ Public Class Form1
         ' Only a host that passes CheckHostName as DNS is used, and it is escaped. Otherwise only
         ' a parsed IP, in its canonical form, goes into the URL.
         If host <> "" AndAlso Uri.CheckHostName(host) = UriHostNameType.Dns Then
-            Process.Start("https://www.virustotal.com/gui/domain/" & Uri.EscapeDataString(host))
+            ApriEsterno("https://www.virustotal.com/gui/domain/" & Uri.EscapeDataString(host))
         ElseIf IPAddress.TryParse(CStr(riga("IpRemoto")), ip) Then
-            Process.Start("https://www.virustotal.com/gui/ip-address/" & ip.ToString())
+            ApriEsterno("https://www.virustotal.com/gui/ip-address/" & ip.ToString())
         End If
     End Sub
 
@@ -895,7 +895,7 @@ Public Class Form1
         Dim ip As IPAddress = Nothing
         ' Si apre solo l'indirizzo IP: nessun host o percorso locale finisce nel browser.
         If IPAddress.TryParse(CStr(riga("IpRemoto")), ip) Then
-            Process.Start("https://ipinfo.io/" & ip.ToString())
+            ApriEsterno("https://ipinfo.io/" & ip.ToString())
         End If
     End Sub
 

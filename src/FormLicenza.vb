@@ -143,12 +143,12 @@ Public Class FormLicenza
     ' ---- Acquisto e varie -----------------------------------------------------------
 
     Private Sub lnkSito_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles lnkSito.LinkClicked
-        Process.Start("https://www.software-house.example")
+        ApriEsterno("https://www.software-house.example")
     End Sub
 
     Private Sub lnkAcquista_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles lnkAcquista.LinkClicked
         Try
-            Process.Start("mailto:info@software-house.example?subject=" & _
+            ApriEsterno("mailto:info@software-house.example?subject=" & _
                 Uri.EscapeDataString("Licenza MonitorPC"))
         Catch ex As System.ComponentModel.Win32Exception
             Clipboard.SetText("info@software-house.example")

@@ -128,7 +128,7 @@ Public Class FormRegistrazione
         Try
             ' Opens the page in the default browser. If no handler is available, the address is
             ' shown so it can be opened by hand.
-            Process.Start(ClientLicenze.UrlServizio & "/privacy.html")
+            ApriEsterno(ClientLicenze.UrlServizio & "/privacy.html")
         Catch ex As System.ComponentModel.Win32Exception
             MessageBox.Show(Me, ClientLicenze.UrlServizio & "/privacy.html",
                             "Informativa sulla privacy", MessageBoxButtons.OK,

@@ -13,4 +13,17 @@ Public Module ServiziPubblici
         Return base.Trim().TrimEnd("/"c) & "/" & originale.Host & originale.PathAndQuery
     End Function
 
+    ''' <summary>
+    ''' Consegna un indirizzo (pagina web, mailto:) o un file al programma di apertura del sistema.
+    ''' On Windows, Process.Start hands it to the shell. Mono's Process.Start only looks for an
+    ''' executable of that name, so on Unix xdg-open gets it, as a single argument.
+    ''' </summary>
+    Public Sub ApriEsterno(destinazione As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", """" & destinazione & """")
+        Else
+            Process.Start(destinazione)
+        End If
+    End Sub
+
 End Module

@@ -31,15 +31,10 @@ Public Module TestiLegali
     Public Sub Apri(nome As String)
         Try
             ' The text is copied to a temporary file because the external viewer needs a path;
-            ' Process.Start opens it with the program registered for the extension. Mono refuses a
-            ' file that is not executable instead of handing it on, so there xdg-open gets it.
+            ' Process.Start opens it with the program registered for the extension.
             Dim percorso = Path.Combine(Path.GetTempPath(), "MonitorPC-" & nome)
             File.WriteAllText(percorso, Testo(nome), Encoding.UTF8)
-            If Environment.OSVersion.Platform = PlatformID.Unix Then
-                Process.Start("xdg-open", """" & percorso & """")
-            Else
-                Process.Start(percorso)
-            End If
+            ApriEsterno(percorso)
         Catch ex As Exception
             ' Any failure in writing or opening only shows a warning and is never rethrown.
             MessageBox.Show("Impossibile aprire " & nome & ": " & ex.Message,
