@@ -175,7 +175,9 @@ Public Class Form1
 
     Private Sub NascondiNelVassoio()
         Hide()
-        ShowInTaskbar = False
+        ' Mono recreates the window when ShowInTaskbar is set and raises Load again; there a
+        ' hidden window has no taskbar entry anyway.
+        If Type.GetType("Mono.Runtime") Is Nothing Then ShowInTaskbar = False
         ' Runs after Hide, so Visible is already False and the connection timer stops.
         AggiornaTimerConnessioni()
         If Not _avvisoVassoioMostrato Then
@@ -190,7 +192,7 @@ Public Class Form1
 
     Friend Sub MostraDalVassoio()
         Show()
-        ShowInTaskbar = True
+        If Type.GetType("Mono.Runtime") Is Nothing Then ShowInTaskbar = True
         If WindowState = FormWindowState.Minimized Then WindowState = FormWindowState.Normal
         Activate()
         MostraTraffico()

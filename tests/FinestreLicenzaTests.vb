@@ -4,7 +4,8 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' Registrazione, attivazione e controllo della prova contro il server sostitutivo, che rifiuta
-''' ogni richiesta. Le finestre girano sotto Xvfb, con la coda dei messaggi smaltita dal test.
+''' ogni richiesta, e la finestra principale in prova che va nel vassoio e ne torna. Le finestre
+''' girano sotto Xvfb, con la coda dei messaggi smaltita dal test.
 ''' </summary>
 Public Class FinestreLicenzaTests
     Implements IClassFixture(Of ServerDiProva)
@@ -125,6 +126,30 @@ Public Class FinestreLicenzaTests
                     Assert.False(chiuso)
                 End Using
             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Form1_VassoioERitorno_SuffissoDiProvaUnaVolta()
+        ' The data folder (LocalApplicationData under Mono) goes to a temporary one for this test.
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "MonitorPC.Tests", Guid.NewGuid().ToString("N")))
+        Try
+            ConInterfaccia(
+                Sub(attendi)
+                    Using finestra As New Form1()
+                        finestra.Show()
+                        Application.DoEvents()
+                        finestra.GetType().GetMethod("NascondiNelVassoio", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(finestra, Nothing)
+                        Assert.False(finestra.Visible)
+                        finestra.MostraDalVassoio()
+                        Application.DoEvents()
+                        Assert.True(finestra.Visible)
+                        Assert.Equal("MonitorPC - traffico di rete e IP pubblico  [versione di prova]", finestra.Text)
+                        Chiama(finestra, "mnuEsci_Click")
+                    End Using
+                End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("XDG_DATA_HOME", Nothing)
+        End Try
     End Sub
 
 End Class
