@@ -725,7 +725,7 @@ Public Class Form1
         If selezionata IsNot Nothing Then
             For Each riga As DataGridViewRow In dgvConnessioni.Rows
                 If ChiaveRiga(TryCast(riga.DataBoundItem, DataRowView)) = selezionata Then
-                    riga.Selected = True
+                    dgvConnessioni.CurrentCell = riga.Cells(0)
                     Exit For
                 End If
             Next

@@ -4,7 +4,8 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' Registrazione, attivazione e controllo della prova contro il server sostitutivo, che rifiuta
-''' ogni richiesta, e la finestra principale in prova che va nel vassoio e ne torna. Le finestre
+''' ogni richiesta, e la finestra principale in prova che va nel vassoio e ne torna e che tiene la
+''' riga corrente delle connessioni quando l'elenco si aggiorna. Le finestre
 ''' girano sotto Xvfb, con la coda dei messaggi smaltita dal test.
 ''' </summary>
 Public Class FinestreLicenzaTests
@@ -148,6 +149,42 @@ Public Class FinestreLicenzaTests
                     End Using
                 End Sub)
         Finally
+            Environment.SetEnvironmentVariable("XDG_DATA_HOME", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Form1_AggiornaConnessioni_LaRigaCorrenteResta()
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "MonitorPC.Tests", Guid.NewGuid().ToString("N")))
+        ' An established connection of the test's own, since the grid shows only established ones at first.
+        Dim ascolto As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        ascolto.Start()
+        Dim cliente As New Net.Sockets.TcpClient()
+        cliente.Connect(CType(ascolto.LocalEndpoint, Net.IPEndPoint))
+        Dim accolto = ascolto.AcceptTcpClient()
+        Try
+            Dim locale = cliente.Client.LocalEndPoint.ToString()
+            ConInterfaccia(
+                Sub(attendi)
+                    Using finestra As New Form1()
+                        finestra.Show()
+                        Dim inAnalisi = Function() Campo(Of Boolean)(finestra, "_analisiInCorso")
+                        Dim rigaDi = Function() finestra.dgvConnessioni.Rows.Cast(Of DataGridViewRow)().
+                            FirstOrDefault(Function(r) CStr(CType(r.DataBoundItem, Data.DataRowView)("Locale")) = locale)
+                        finestra.tabPrincipale.SelectedTab = finestra.tabConnessioni
+                        Assert.True(attendi(Function() Not inAnalisi() AndAlso rigaDi() IsNot Nothing))
+                        finestra.dgvConnessioni.CurrentCell = rigaDi().Cells(0)
+                        Chiama(finestra, "btnAggiornaConnessioni_Click")
+                        Assert.True(attendi(Function() Not inAnalisi()))
+                        Dim corrente = finestra.GetType().GetMethod("RigaSelezionata", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(finestra, Nothing)
+                        Assert.Same(rigaDi().DataBoundItem, corrente)
+                        Chiama(finestra, "mnuEsci_Click")
+                    End Using
+                End Sub)
+        Finally
+            cliente.Close()
+            accolto.Close()
+            ascolto.Stop()
             Environment.SetEnvironmentVariable("XDG_DATA_HOME", Nothing)
         End Try
     End Sub
