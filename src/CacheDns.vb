@@ -21,8 +21,9 @@ Public NotInheritable Class CacheDns
 
         Try
             Using searcher As New ManagementObjectSearcher("root\StandardCimv2",
-                    "SELECT Entry, Name, Data, Type FROM MSFT_DNSClientCache WHERE Status = 0")
-                For Each riga As ManagementBaseObject In searcher.Get()
+                    "SELECT Entry, Name, Data, Type FROM MSFT_DNSClientCache WHERE Status = 0"),
+                  risultati As ManagementObjectCollection = searcher.Get()
+                For Each riga As ManagementBaseObject In risultati
                     Using riga
                         Dim tipo = Convert.ToInt32(riga("Type"))
                         ' Solo le risposte con un indirizzo IP (A=1, AAAA=28)

@@ -20,8 +20,8 @@ Public Module Formato
         ' Fewer decimals as the number grows, with none for plain bytes: 1536 gives "1.50 KB",
         ' 153600 gives "150 KB".
         Dim formato As String = If(i = 0, "0",
-                                If(valore < 10, "0.00",
-                                If(valore < 100, "0.0",
+                                If(Math.Abs(valore) < 10, "0.00",
+                                If(Math.Abs(valore) < 100, "0.0",
                                 "0")))
         Return valore.ToString(formato, CultureInfo.CurrentCulture) & " " & Suffissi(i)
     End Function

@@ -67,19 +67,20 @@ Public NotInheritable Class MonitorTraffico
 
     Public Function Campiona() As List(Of StatoInterfaccia)
         Dim istante = _orologio.Elapsed
-        ' Time since the previous call. The first call measures from when the object was created.
+        ' Time since the previous call that read the adapter list. The first call measures from
+        ' when the object was created.
         Dim secondi = (istante - _ultimaLettura).TotalSeconds
-        _ultimaLettura = istante
 
         Dim risultato As New List(Of StatoInterfaccia)
         Dim schede As NetworkInterface()
         Try
             schede = NetworkInterface.GetAllNetworkInterfaces()
         Catch ex As NetworkInformationException
-            ' If the adapter list cannot be read, an empty list is returned and the counters and
-            ' session totals stay unchanged.
+            ' If the adapter list cannot be read, an empty list is returned and the counters,
+            ' session totals and time of the last reading stay unchanged.
             Return risultato
         End Try
+        _ultimaLettura = istante
 
         For Each scheda In schede
             ' Interfaces that are skipped keep their counters. When one returns, its first
