@@ -152,8 +152,8 @@ Public NotInheritable Class ClientLicenze
     End Function
 
     Private Function Chiamata(percorso As String, corpo As Dictionary(Of String, Object)) As EsitoServizio
-        Dim dapuligato As String = Nothing
-        Return Chiamata(percorso, corpo, dapuligato)
+        Dim testoIgnorato As String = Nothing
+        Return Chiamata(percorso, corpo, testoIgnorato)
     End Function
 
     Private Function Chiamata(percorso As String, corpo As Dictionary(Of String, Object), ByRef testo As String) As EsitoServizio
@@ -166,10 +166,10 @@ Public NotInheritable Class ClientLicenze
             r.ReadWriteTimeout = ATTESA_MS
             ' If no version is available, the agent ends with "/".
             r.UserAgent = _prodotto & "/" & Reflection.Assembly.GetEntryAssembly()?.GetName().Version?.ToString()
-            Dim [byte] = Encoding.UTF8.GetBytes(Json.Serialize(corpo))
+            Dim byteCorpo = Encoding.UTF8.GetBytes(Json.Serialize(corpo))
 
             Using flusso = r.GetRequestStream()
-                flusso.Write([byte], 0, [byte].Length)
+                flusso.Write(byteCorpo, 0, byteCorpo.Length)
             End Using
 
             Using risposta = CType(r.GetResponse(), HttpWebResponse)

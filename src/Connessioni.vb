@@ -187,11 +187,11 @@ Public Module Connessioni
     End Function
 
     Private Function Indirizzo(dati As Byte(), pos As Integer, lunghezza As Integer, scope As UInteger) As IPAddress
-        Dim [byte] As Byte() = New Byte(lunghezza - 1) {}
-        Array.Copy(dati, pos, [byte], 0, lunghezza)
+        Dim byteIndirizzo As Byte() = New Byte(lunghezza - 1) {}
+        Array.Copy(dati, pos, byteIndirizzo, 0, lunghezza)
         ' Only IPv6 addresses carry a scope id. The 4-byte constructor takes none.
-        If lunghezza = 16 Then Return New IPAddress([byte], scope)
-        Return New IPAddress([byte])
+        If lunghezza = 16 Then Return New IPAddress(byteIndirizzo, scope)
+        Return New IPAddress(byteIndirizzo)
     End Function
 
     ''' <summary>La porta nell'ordine di rete (big-endian) in cui si trova nella

@@ -354,30 +354,30 @@ Public Class Form1
     Private Sub MostraTraffico()
         Dim id = IdSelezionato()
         Dim storiaScelta = Storia(id)
-        Dim ora As Double, oraTx As Double
+        Dim oraRx As Double, oraTx As Double
         ' An empty history shows zero speeds.
         If storiaScelta.Campioni.Count > 0 Then
-            ora = storiaScelta.Ultimo.Rx
+            oraRx = storiaScelta.Ultimo.Rx
             oraTx = storiaScelta.Ultimo.Tx
         End If
 
-        lblDownloadOra.Text = GIU & " " & Formato.FormattaVelocita(ora)
+        lblDownloadOra.Text = GIU & " " & Formato.FormattaVelocita(oraRx)
         lblUploadOra.Text = SU & " " & Formato.FormattaVelocita(oraTx)
         lblPicco.Text = "Picco dall'avvio:   " & GIU & " " & Formato.FormattaVelocita(storiaScelta.PiccoRx) &
                         "    " & SU & " " & Formato.FormattaVelocita(storiaScelta.PiccoTx)
 
-        Dim avvio As Long, avvioTx As Long
+        Dim avvioRx As Long, avvioTx As Long
         If id = ID_TUTTE Then
-            avvio = _monitor.RxSessione
+            avvioRx = _monitor.RxSessione
             avvioTx = _monitor.TxSessione
         Else
             Dim s = _ultimiStati.FirstOrDefault(Function(x) x.Id = id)
             If s IsNot Nothing Then
-                avvio = s.RxSessione
+                avvioRx = s.RxSessione
                 avvioTx = s.TxSessione
             End If
         End If
-        lblSessione.Text = "Dall'avvio:   ricevuti " & Formato.FormattaByte(avvio) &
+        lblSessione.Text = "Dall'avvio:   ricevuti " & Formato.FormattaByte(avvioRx) &
                            "    inviati " & Formato.FormattaByte(avvioTx)
 
         ' Tutte le interfacce, indipendentemente da quella mostrata nel grafico.

@@ -137,15 +137,15 @@ Public NotInheritable Class IndiceMinacce
 
     ' Verifica se l'IP e' nella lista
     Public Function CercaIp(ip As System.Net.IPAddress) As FonteMinacce
-        Dim sinonimo As FonteMinacce = Nothing
+        Dim fonte As FonteMinacce = Nothing
         If ip.AddressFamily = Sockets.AddressFamily.InterNetworkV6 Then
             ' IPv4-mapped addresses are looked up in the IPv4 tables.
             If ip.IsIPv4MappedToIPv6 Then Return CercaIp(ip.MapToIPv4())
-            _ipv6.TryGetValue(ip.ToString(), sinonimo)
-            Return sinonimo
+            _ipv6.TryGetValue(ip.ToString(), fonte)
+            Return fonte
         End If
         Dim numero = InNumero(ip)
-        If _ip.TryGetValue(numero, sinonimo) Then Return sinonimo
+        If _ip.TryGetValue(numero, fonte) Then Return fonte
 
         ' Finds the last range starting at or below the address; since ranges don't overlap, only
         ' that one can contain it.
@@ -176,10 +176,10 @@ Public NotInheritable Class IndiceMinacce
 
         ' Candidates run from most to least specific, so the longest listed match wins.
         For Each chiave In candidati
-            Dim sinonimo As FonteMinacce = Nothing
-            If _domini.TryGetValue(chiave, sinonimo) Then
+            Dim fonte As FonteMinacce = Nothing
+            If _domini.TryGetValue(chiave, fonte) Then
                 voceTrovata = chiave
-                Return sinonimo
+                Return fonte
             End If
         Next
         Return Nothing

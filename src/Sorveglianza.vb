@@ -145,12 +145,12 @@ Public NotInheritable Class Sorveglianza
         ' gives one alert listing all of its addresses.
         For Each coppia In _dns.Tutte()
             For Each host In coppia.Value
-                Dim elenco2 As List(Of String) = Nothing
-                If Not perHost.TryGetValue(host, elenco2) Then
-                    elenco2 = New List(Of String)
-                    perHost(host) = elenco2
+                Dim indirizzi As List(Of String) = Nothing
+                If Not perHost.TryGetValue(host, indirizzi) Then
+                    indirizzi = New List(Of String)
+                    perHost(host) = indirizzi
                 End If
-                elenco2.Add(coppia.Key)
+                indirizzi.Add(coppia.Key)
             Next
         Next
         For Each coppia In perHost
