@@ -1,6 +1,3 @@
-Imports System.Drawing
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' Finestra di attivazione della licenza con il codice ricevuto per email.
 ''' </summary>

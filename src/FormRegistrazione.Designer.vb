@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 Partial Class FormRegistrazione
     Inherits Form
 
