@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' Modulo di registrazione richiesto prima del rilascio del codice di
 ''' attivazione. I campi obbligatori sono nome, cognome, email e nome
@@ -49,11 +47,11 @@ Public Class FormRegistrazione
         Dim riga = 1
         ' Each entry holds the label, its text box and the maximum length allowed.
         Dim campi = {
-            Tuple.Create("Nome", CType(txtNome, TextBox), 100),
-            Tuple.Create("Cognome", CType(txtCognome, TextBox), 100),
-            Tuple.Create("Email", CType(txtEmail, TextBox), 254),
-            Tuple.Create("Azienda", CType(txtAzienda, TextBox), 200),
-            Tuple.Create("Cellulare (facoltativo)", CType(txtCellulare, TextBox), 25)
+            Tuple.Create("Nome", txtNome, 100),
+            Tuple.Create("Cognome", txtCognome, 100),
+            Tuple.Create("Email", txtEmail, 254),
+            Tuple.Create("Azienda", txtAzienda, 200),
+            Tuple.Create("Cellulare (facoltativo)", txtCellulare, 25)
         }
         For Each campo In campi
             griglia.Controls.Add(New Label() With {

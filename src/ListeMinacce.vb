@@ -130,11 +130,10 @@ Public NotInheritable Class ListeMinacce
     End Function
 
     Public Async Function AggiornaAsync(forza As Boolean) As Task
-        Dim cartella = _cartella
-        Directory.CreateDirectory(cartella)
+        Directory.CreateDirectory(_cartella)
         Dim scaricamenti As New List(Of Task)()
         For Each fonte In Fonti
-            Dim percorso = Path.Combine(cartella, fonte.NomeFile)
+            Dim percorso = Path.Combine(_cartella, fonte.NomeFile)
             ' Expiry uses the file's write time: with 24 hours of validity, a file written 25
             ' hours ago is downloaded again. A missing file always is.
             Dim scaduta = Not File.Exists(percorso) OrElse
