@@ -288,9 +288,8 @@ Public Class Form1
             txIntervallo += s.TxIntervallo
         Next
 
-        ' The key must equal ID_TUTTE, because that is the history IdSelezionato reads for the
-        ' total.
-        Storia("").Aggiungi(istante, rxTotale, txTotale, SECONDI_GRAFICO)
+        ' ID_TUTTE is the history IdSelezionato reads for the total.
+        Storia(ID_TUTTE).Aggiungi(istante, rxTotale, txTotale, SECONDI_GRAFICO)
         _ultimiStati = stati
         ' The history receives byte counts for the interval, not rates. Up to 60 samples stay only
         ' in memory until the next save.

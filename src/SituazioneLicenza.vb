@@ -26,8 +26,8 @@ Public NotInheritable Class SituazioneLicenza
                 Return If(GiorniRimasti = 1, "Versione di prova: ultimo giorno",
                           "Versione di prova: " & GiorniRimasti & " giorni rimanenti")
             Case StatoLicenza.ProvaScaduta
-                ' The 30 days are fixed text, not taken from GiorniRimasti.
-                Return "Il periodo di prova di " & 30 & " giorni e' terminato"
+                ' The length of the trial, not GiorniRimasti.
+                Return "Il periodo di prova di " & GestioneLicenza.GIORNI_PROVA & " giorni e' terminato"
             Case StatoLicenza.Attiva
                 Return "Licenza attiva, " & DescrizioneLicenza()
             Case Else
